@@ -27,11 +27,13 @@ Public Class OzProgressBarTests
     End Function
 
     Private Shared Function CountPixels(ByVal bmp As Bitmap, ByVal color As Color) As Integer
+        Dim count As Integer
         For x As Integer = 0 To bmp.Width - 1
             For y As Integer = 0 To bmp.Height - 1
-                If bmp.GetPixel(x, y).ToArgb() = color.ToArgb() Then CountPixels += 1
+                If bmp.GetPixel(x, y).ToArgb() = color.ToArgb() Then count += 1
             Next
         Next
+        Return count
     End Function
 
     <Fact> Public Sub RangeKeepsValueBetweenMinimumAndMaximum()

@@ -38,9 +38,9 @@ Public Class ExampleForm
     End Sub
 
     Private Sub _Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _Timer.Tick
-        For Each bar As OzProgressBar.OzProgressBar In New OzProgressBar.OzProgressBar() {_PanelBar, _FormBar}
-            If bar.Value < bar.Maximum Then bar.Value += 1
-        Next
+        ' Both bars have the same range, so they reach Maximum on the same tick.
+        _PanelBar.Value += 1
+        _FormBar.Value += 1
         If _FormBar.Value = _FormBar.Maximum Then _Timer.Stop()
     End Sub
 End Class

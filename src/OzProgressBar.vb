@@ -688,6 +688,8 @@ Public Class OzProgressBar
                             ' A PathGradientBrush paints only inside its path, so filling the
                             ' bounding rectangle draws just the ellipse.
                             g.FillRectangle(pgbrush, rectBar)
+                            pgbrush.Dispose()
+                            gpath.Dispose()
                         Next
 
                     Case BarTypeConstants.Wave, BarTypeConstants.MovablePoint
@@ -835,6 +837,8 @@ Public Class OzProgressBar
                             PGBrush_BlinkingMovablePoint.SurroundColors = New System.Drawing.Color() {_BarColor}
                             g.FillRectangle(PGBrush_BlinkingMovablePoint, rectBar)
                             g.DrawEllipse(New System.Drawing.Pen(_BarColor), rectBar)
+                            PGBrush_BlinkingMovablePoint.Dispose()
+                            gPath_BlinkingMovablePoint.Dispose()
 
                         Case BarTypeConstants.MovablePoint
                             Dim iSquareSize As Integer
@@ -867,6 +871,8 @@ Public Class OzProgressBar
                             PGBrush_MovablePoint.SurroundColors = New System.Drawing.Color() {_BarColor}
                             g.FillRectangle(PGBrush_MovablePoint, rectBar)
                             g.DrawEllipse(New System.Drawing.Pen(_BarColor), rectBar)
+                            PGBrush_MovablePoint.Dispose()
+                            gPath_MovablePoint.Dispose()
 
                         ' This type draws no point, only the etched centre line and an etched
                         ' vertical mark at the progress position.
@@ -977,6 +983,14 @@ Public Class OzProgressBar
                                 rectBar = New Rectangle(X * diameter + 2, Yline + iLedsDown, diameter - 4, diameter - 4)
                                 g.DrawImage(DirectCast(rMapOn, Image), rectBar)
                             Next
+                            pgbrush_off.Dispose()
+                            pgbrush_on.Dispose()
+                            gPath_off.Dispose()
+                            gPath_on.Dispose()
+                            g1.Dispose()
+                            g2.Dispose()
+                            rMapOff.Dispose()
+                            rMapOn.Dispose()
 
                         ' Segments are Height - 3 apart and 4 px smaller than that. At height
                         ' 29 they are 22 px squares on a 26 px pitch, and 78 px of progress
@@ -1019,6 +1033,10 @@ Public Class OzProgressBar
                                                         diameter - 4, diameter - 4)
                                 g.DrawImage(DirectCast(rMapOff, Image), rectBar)
                             Next
+                            pgbrush_off.Dispose()
+                            gPath_off.Dispose()
+                            g1.Dispose()
+                            rMapOff.Dispose()
 
                     End Select
                 End If
@@ -1107,6 +1125,9 @@ Public Class OzProgressBar
             End If
             'Display everything
             e.Graphics.DrawImage(ozpBMP, 0, 0)
+            stFormat.Dispose()
+            g.Dispose()
+            ozpBMP.Dispose()
         Catch x As Exception
         End Try
     End Sub

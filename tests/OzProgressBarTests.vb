@@ -65,6 +65,15 @@ Public Class OzProgressBarTests
         Assert.ThrowsAny(Of Exception)(Sub() _Bar.BarWidth = 0)
         Assert.ThrowsAny(Of Exception)(Sub() _Bar.BarWidth = 101)
         Assert.Equal(5, _Bar.BarWidth)
+
+        ' Each paint must release its offscreen bitmap: 25 paints of 1000 x 1000 would
+        ' otherwise keep about 100 MB.
+        _Bar.Size = New Size(1000, 1000)
+        Dim before As Long = Process.GetCurrentProcess().PrivateMemorySize64
+        For i As Integer = 1 To 25
+            _Bar.Refresh()
+        Next
+        Assert.True(Process.GetCurrentProcess().PrivateMemorySize64 - before < 40 * 1048576L)
     End Sub
 
     <Theory>

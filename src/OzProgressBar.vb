@@ -562,7 +562,6 @@ Public Class OzProgressBar
         If Not IsNothing(_StatusBarPanel) Then
             Dim intStart As Integer
             Dim objPanel As StatusBarPanel
-            Dim objItem As Object
 
             'create reference to status bar the
             'progress bar is contained in
@@ -570,8 +569,7 @@ Public Class OzProgressBar
 
             'calculate total width of all panels
             'which occur before target panel
-            For Each objItem In _StatusBar.Panels
-                objPanel = CType(objItem, StatusBarPanel)
+            For Each objPanel In _StatusBar.Panels
                 ' Panels are matched by reference, not by text or width. If the target is not
                 ' in the collection, Left becomes the total width of all panels.
                 If (objPanel Is _StatusBarPanel) Then Exit For
@@ -602,7 +600,6 @@ Public Class OzProgressBar
             Dim g As Graphics = Graphics.FromImage(ozpBMP)
 
             Dim intMinMaxDiff As Integer
-            Dim iTextWidth As Integer
             Dim iBarWidth As Integer
             Dim rectfText As RectangleF
             Dim rectComplete As Rectangle
@@ -613,8 +610,6 @@ Public Class OzProgressBar
             'Set the smoothing mode for the image
             g.SmoothingMode = SmoothingMode.AntiAlias
 
-            'Get the text width for centering the text
-            iTextWidth = g.MeasureString("Xy", Me.Font).Width
             'Get the string format for formatting the text
             Dim stFormat As StringFormat = StringFormat.GenericDefault
             ' Vertical centring is shared by all three strings. Horizontal alignment is set
@@ -975,13 +970,13 @@ Public Class OzProgressBar
                             ' 310.
                             For X = 0 To ozpBMP.Width / diameter - 1
                                 rectBar = New Rectangle(X * diameter + 2, Yline + iLedsDown, diameter - 4, diameter - 4)
-                                g.DrawImage(DirectCast(rMapOff, Image), rectBar)
+                                g.DrawImage(rMapOff, rectBar)
                             Next
 
                             'Draw the foreground LEDs - use for actual percentage
                             For X = 0 To intLeds
                                 rectBar = New Rectangle(X * diameter + 2, Yline + iLedsDown, diameter - 4, diameter - 4)
-                                g.DrawImage(DirectCast(rMapOn, Image), rectBar)
+                                g.DrawImage(rMapOn, rectBar)
                             Next
                             pgbrush_off.Dispose()
                             pgbrush_on.Dispose()
@@ -1031,7 +1026,7 @@ Public Class OzProgressBar
                             For X = 0 To intLeds
                                 rectBar = New Rectangle(X * diameter + 2, iLedsDown + 2, _
                                                         diameter - 4, diameter - 4)
-                                g.DrawImage(DirectCast(rMapOff, Image), rectBar)
+                                g.DrawImage(rMapOff, rectBar)
                             Next
                             pgbrush_off.Dispose()
                             gPath_off.Dispose()

@@ -991,47 +991,47 @@ Public Class OzProgressBar
                         ' 29 they are 22 px squares on a 26 px pitch, and 78 px of progress
                         ' gives 78 / 26 - 1 = 2, so 3 segments.
                         Case BarTypeConstants.Segmented3D
-                            Dim diameter As Integer
-                            Dim rMapOff As Bitmap       'This is the shape which represents a segment
+                            Dim segmentSize As Integer
+                            Dim rMapSegment As Bitmap       'This is the shape which represents a segment
                             Dim g1 As Graphics
 
                             'Size of each segment
-                            diameter = ozpBMP.Height - 3
-                            rMapOff = New Bitmap(diameter - 4, diameter - 4)
-                            g1 = System.Drawing.Graphics.FromImage(rMapOff)
+                            segmentSize = ozpBMP.Height - 3
+                            rMapSegment = New Bitmap(segmentSize - 4, segmentSize - 4)
+                            g1 = System.Drawing.Graphics.FromImage(rMapSegment)
 
                             'Draw the segment
-                            Dim gPath_off As New GraphicsPath
-                            Dim rect_off As Rectangle
+                            Dim gPath_Segment As New GraphicsPath
+                            Dim rect_Segment As Rectangle
                             'Create rectangle
-                            rect_off = New Rectangle(0, 0, rMapOff.Width, _
-                                                  rMapOff.Height)
-                            gPath_off.AddRectangle(rect_off)
+                            rect_Segment = New Rectangle(0, 0, rMapSegment.Width, _
+                                                  rMapSegment.Height)
+                            gPath_Segment.AddRectangle(rect_Segment)
                             'Create the gradient path brush and draw it
-                            Dim pgbrush_off As New PathGradientBrush(gPath_off)
-                            pgbrush_off.CenterPoint = New PointF((rect_off.Right - rect_off.Left) / 3 + rect_off.Left, (rect_off.Bottom - rect_off.Top) / 3 + rect_off.Top)
-                            pgbrush_off.CenterColor = System.Drawing.Color.White
-                            pgbrush_off.SurroundColors = New System.Drawing.Color() {_BarColor}
-                            g1.FillRectangle(pgbrush_off, rect_off)
-                            g1.DrawRectangle(New System.Drawing.Pen(_BarColor), rect_off)
+                            Dim pgbrush_Segment As New PathGradientBrush(gPath_Segment)
+                            pgbrush_Segment.CenterPoint = New PointF((rect_Segment.Right - rect_Segment.Left) / 3 + rect_Segment.Left, (rect_Segment.Bottom - rect_Segment.Top) / 3 + rect_Segment.Top)
+                            pgbrush_Segment.CenterColor = System.Drawing.Color.White
+                            pgbrush_Segment.SurroundColors = New System.Drawing.Color() {_BarColor}
+                            g1.FillRectangle(pgbrush_Segment, rect_Segment)
+                            g1.DrawRectangle(New System.Drawing.Pen(_BarColor), rect_Segment)
 
-                            Dim iLedsDown As Integer
-                            Dim intLeds As Integer
+                            Dim iSegmentsDown As Integer
+                            Dim intSegments As Integer
                             Dim X As Integer
 
-                            iLedsDown = 1
-                            intLeds = iBarWidth / diameter - 1
+                            iSegmentsDown = 1
+                            intSegments = iBarWidth / segmentSize - 1
 
                             'Draw the segments - use for actual percentage
-                            For X = 0 To intLeds
-                                rectBar = New Rectangle(X * diameter + 2, iLedsDown + 2, _
-                                                        diameter - 4, diameter - 4)
-                                g.DrawImage(rMapOff, rectBar)
+                            For X = 0 To intSegments
+                                rectBar = New Rectangle(X * segmentSize + 2, iSegmentsDown + 2, _
+                                                        segmentSize - 4, segmentSize - 4)
+                                g.DrawImage(rMapSegment, rectBar)
                             Next
-                            pgbrush_off.Dispose()
-                            gPath_off.Dispose()
+                            pgbrush_Segment.Dispose()
+                            gPath_Segment.Dispose()
                             g1.Dispose()
-                            rMapOff.Dispose()
+                            rMapSegment.Dispose()
 
                     End Select
                 End If

@@ -14,7 +14,7 @@ Public Class ThemeInfo
 End Class
 
 ''' <summary>
-''' One theme class and its parts, looked up by part name with the theme API's numbers.
+''' One theme class and its parts, looked up by part name.
 ''' </summary>
 Public Class ThemeClass
     Private _ClassName As String
@@ -27,9 +27,9 @@ Public Class ThemeClass
         Get
             Select Case _ClassName & "." & partName
                 Case "PROGRESS.BAR"
-                    Return New ThemePart(_ClassName, 1)
+                    Return New ThemePart(VisualStyleElement.ProgressBar.Bar.Normal)
                 Case "PROGRESS.CHUNK"
-                    Return New ThemePart(_ClassName, 3)
+                    Return New ThemePart(VisualStyleElement.ProgressBar.Chunk.Normal)
             End Select
             Throw New ArgumentException("Unknown theme part " & _ClassName & "." & partName)
         End Get
@@ -37,16 +37,14 @@ Public Class ThemeClass
 End Class
 
 Public Class ThemePart
-    Private _ClassName As String
-    Private _Part As Integer
+    Private _Element As VisualStyleElement
 
-    Public Sub New(ByVal className As String, ByVal part As Integer)
-        _ClassName = className
-        _Part = part
+    Public Sub New(ByVal element As VisualStyleElement)
+        _Element = element
     End Sub
 
     Public Sub DrawBackground(ByVal g As Graphics, ByVal r As Rectangle)
-        Dim renderer As New VisualStyleRenderer(_ClassName, _Part, 0)
+        Dim renderer As New VisualStyleRenderer(_Element)
         renderer.DrawBackground(g, r)
     End Sub
 End Class
